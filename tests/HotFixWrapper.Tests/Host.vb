@@ -1,0 +1,65 @@
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+' A folder for one run of the wrapper, started as a user starts it, with its dialogs answered through
+' xdotool under Xvfb. The user's Documents folder (HOME under Mono) is DIR/home.
+Public Class Host
+    Implements IDisposable
+
+    Public Shared ReadOnly Root As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../.."))
+    Public ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "hotfix-" & Guid.NewGuid().ToString("N"))
+    Public Wrapper As Process
+
+    Public Sub New()
+        Directory.CreateDirectory(Dir & "/home")
+    End Sub
+
+    Public Sub Start()
+        Wrapper = Run("cd " & Dir & " && HOME=" & Dir & "/home exec mono " & Root & "/src/bin/Debug/net48/HotFixWrapper.exe")
+    End Sub
+
+    ' Waits for a visible window titled with the resource string, other than the previous one, and
+    ' presses the key in it.
+    Public Function Answer(ByVal title As String, ByVal key As String, Optional ByVal previous As String = "") As String
+        For i As Integer = 1 To 120
+            Dim search As Process = Run("xdotool search --onlyvisible --name '^" & Text(title) & "$'")
+            Dim window As String = search.StandardOutput.ReadToEnd().Split(ControlChars.Lf).FirstOrDefault(Function(w) w <> "" AndAlso w <> previous)
+            If window IsNot Nothing Then
+                Thread.Sleep(500)
+                Run("xdotool key --window " & window & " " & key).WaitForExit()
+                Return window
+            End If
+            Thread.Sleep(500)
+        Next
+        Throw New TimeoutException("No window titled " & title)
+    End Function
+
+    Public Function Ended() As Boolean
+        Return Wrapper.WaitForExit(30000)
+    End Function
+
+    Public Function Log() As String
+        Dim sFile As String = Dir & "/home/Hotfix_LogFile.txt"
+        Return If(File.Exists(sFile), File.ReadAllText(sFile), Nothing)
+    End Function
+
+    Public Function Snapshot() As String()
+        Return Directory.GetFileSystemEntries(Dir, "*", SearchOption.AllDirectories).Where(Function(f) Not f.StartsWith(Dir & "/home")).OrderBy(Function(f) f).ToArray()
+    End Function
+
+    Public Shared Function Text(ByVal name As String) As String
+        Return XDocument.Load(Root & "/src/My Project/Resources.resx").Root.Elements("data").First(Function(d) d.@name = name).<value>.Value
+    End Function
+
+    Shared Function Run(ByVal command As String) As Process
+        Dim psi As New ProcessStartInfo("bash", "-c """ & command & """")
+        psi.UseShellExecute = False
+        psi.RedirectStandardOutput = True
+        psi.WorkingDirectory = Root
+        Return Process.Start(psi)
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Wrapper IsNot Nothing AndAlso Not Wrapper.HasExited Then Wrapper.Kill()
+        Directory.Delete(Dir, True)
+    End Sub
+End Class
