@@ -376,9 +376,9 @@ Public Class Form1
             For Each sFile In sLanguageFiles
                 ' The source folder is relative to the wrapper's location. Resource files that are
                 ' not present there are skipped without setting bFailed.
-                If File.Exists(sLanguagePath & "\" & sFile) Then
+                If File.Exists(Path.Combine(sLanguagePath, sFile)) Then
                     Try
-                        File.Copy(sLanguagePath & "\" & sFile, sLocaleTarget & "\" & sFile, True)
+                        File.Copy(Path.Combine(sLanguagePath, sFile), sLocaleTarget & "\" & sFile, True)
                         swLog.WriteLine("Copied " & sLocaleTarget & "\" & sFile)
                     Catch exu As UnauthorizedAccessException
                         swLog.WriteLine(sFile & " UnauthorizedAccessException." & vbCrLf & exu.Message)

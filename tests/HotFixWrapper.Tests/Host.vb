@@ -1,7 +1,8 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
-' A folder for one run of the wrapper, started as a user starts it, with its dialogs answered through
-' xdotool under Xvfb. The user's Documents folder (HOME under Mono) is DIR/home.
+' A stand-in host for one run of the wrapper, laid out and started through stubs/host.sh as a user
+' starts it, with its dialogs answered through xdotool under Xvfb. The user's Documents folder (HOME
+' under Mono) is DIR/home.
 Public Class Host
     Implements IDisposable
 
@@ -9,12 +10,23 @@ Public Class Host
     Public ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "hotfix-" & Guid.NewGuid().ToString("N"))
     Public Wrapper As Process
 
-    Public Sub New()
+    ' The settings are host.sh's variables, such as HOST_LANGUAGE=UK.
+    Public Sub New(Optional ByVal settings As String = "")
+        Run("env " & settings & " bash stubs/host.sh " & Dir & " layout").WaitForExit()
         Directory.CreateDirectory(Dir & "/home")
     End Sub
 
-    Public Sub Start()
-        Wrapper = Run("cd " & Dir & " && HOME=" & Dir & "/home exec mono " & Root & "/src/bin/Debug/net48/HotFixWrapper.exe")
+    ' The prefix comes before host.sh, such as LANG=fr_FR.UTF-8.
+    Public Sub Start(Optional ByVal prefix As String = "")
+        Wrapper = Run("exec env HOME=" & Dir & "/home " & prefix & " bash stubs/host.sh " & Dir & " start")
+    End Sub
+
+    ' OK on the disclaimer, then OK on the closing message.
+    Public Sub Apply(Optional ByVal result As String = "SuccessTitle", Optional ByVal prefix As String = "")
+        Start(prefix)
+        Answer("DisclaimerTitle", "Return")
+        Answer(result, "Return")
+        Assert.True(Ended())
     End Sub
 
     ' Waits for a visible window titled with the resource string, other than the previous one, and
@@ -44,6 +56,11 @@ Public Class Host
 
     Public Function Snapshot() As String()
         Return Directory.GetFileSystemEntries(Dir, "*", SearchOption.AllDirectories).Where(Function(f) Not f.StartsWith(Dir & "/home")).OrderBy(Function(f) f).ToArray()
+    End Function
+
+    ' The arguments each stand-in call recorded, with the paths' separators made plain.
+    Public Function Calls(ByVal program As String) As String()
+        Return Directory.GetFiles(Dir, program & ".*.call", SearchOption.AllDirectories).Select(Function(f) File.ReadAllText(f).Replace("\", "/").Replace("//", "/")).ToArray()
     End Function
 
     Public Shared Function Text(ByVal name As String) As String
