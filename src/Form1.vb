@@ -133,6 +133,7 @@ Public Class Form1
                 MsgBox(sMessage, MsgBoxStyle.Critical, My.Resources.AdminTitle)
 
                 swLog.WriteLine("Not a member of Administrators")
+                swLog.Flush()
                 End
             End If
         Catch ex As System.Security.SecurityException
@@ -174,6 +175,7 @@ Public Class Form1
             Dim sMessage As String = My.Resources.Not90a & vbLf & My.Resources.Closing
             MsgBox(sMessage, MsgBoxStyle.Critical, My.Resources.VersionTitle)
             swLog.WriteLine("Not version 9.1")
+            swLog.Flush()
             End
         End If
     End Sub
@@ -195,11 +197,12 @@ Public Class Form1
         swLog.WriteLine("ACT! product is " & sTemp)
 
         'This hotfix applies to ACT! for Windows only, exit if the machine does not have ACT! for Windows installed
-        If sTemp.IndexOf("Web") > 0 Then
+        If sTemp.IndexOf("Web") >= 0 Then
             Dim sMessage As String
             sMessage = My.Resources.NotWeb & vbLf & My.Resources.Closing
             MsgBox(sMessage, MsgBoxStyle.Critical, My.Resources.VersionTitle)
             swLog.WriteLine("Not Windows")
+            swLog.Flush()
             End
         End If
         swLog.WriteLine("")
@@ -225,6 +228,7 @@ Public Class Form1
             ' Each retry adds a stack frame.
             If CDbl(retVal) = 2 Then
                 swLog.WriteLine("ACT! application(s) open.  User chose to cancel.")
+                swLog.Flush()
                 End
             Else
                 CheckForOpenACT()
@@ -263,6 +267,7 @@ Public Class Form1
             retVal = MsgBox(sMessage, MsgBoxStyle.OkCancel, My.Resources.MsTitle)
             If CDbl(retVal) = 2 Then
                 swLog.WriteLine("Microsoft application(s) open.  User chose to cancel.")
+                swLog.Flush()
                 End
             Else
                 ' This re-checks by recursion, the same way CheckForOpenACT does. Only Cancel (2)
@@ -286,6 +291,14 @@ Public Class Form1
         Catch ex As Exception
 
         End Try
+
+        'Without an install path there is nothing to patch
+        If sInstallPath Is Nothing Then
+            swLog.WriteLine("Install path not found")
+            swLog.Flush()
+            MsgBox(My.Resources.HotfixFailed, MsgBoxStyle.Critical, My.Resources.FailTitle)
+            End
+        End If
 
         'Make sure it ends with a \
         If sInstallPath.EndsWith("\") = False Then
@@ -418,6 +431,7 @@ Public Class Form1
         Dim sAssembly() As String = {"Act.Shared.LicProvider", "Act.Shared.Utilities", "Act.UI.WordProcessor", "Act.Office.Addin"}
 
         Dim psi As ProcessStartInfo = New ProcessStartInfo(sInstallPath & "gacutil.exe")
+        Dim pGacutil As Process
         psi.WindowStyle = ProcessWindowStyle.Hidden
 
         'UnGAC the assemblies
@@ -426,10 +440,12 @@ Public Class Form1
                 ' Uninstall goes by display name and is pinned to 9.1.162.0. Other versions of the
                 ' same assembly stay in the GAC.
                 psi.Arguments = "/silent /u " & sFile & ",Version=9.1.162.0"
-                ' Process.Start does not wait or read the exit code. The catch only sees a failure
-                ' to launch gacutil, and "unGACed" means the command was started. Because nothing
-                ' waits, the uninstalls can still be running when InstallAssemblyFiles starts.
-                Process.Start(psi)
+                ' Each gacutil call is awaited, so no uninstall is still running when
+                ' InstallAssemblyFiles starts, and a non-zero exit code counts as a failure.
+                ' gacutil exits 0 when nothing matches the name.
+                pGacutil = Process.Start(psi)
+                pGacutil.WaitForExit()
+                If pGacutil.ExitCode <> 0 Then Throw New Exception("gacutil exit code " & pGacutil.ExitCode)
                 swLog.WriteLine("unGACed " & sFile)
             Catch ex As Exception
                 swLog.WriteLine(sFile & " failed unGAC." & vbCrLf & ex.Message)
@@ -447,7 +463,9 @@ Public Class Form1
                     ' is removed for each listed older version, e.g.
                     ' policy.8.2.Act.Shared.Utilities.
                     psi.Arguments = "/silent /u policy." & sPolicy & "." & sFile & ",Version=9.1.162.0"
-                    Process.Start(psi)
+                    pGacutil = Process.Start(psi)
+                    pGacutil.WaitForExit()
+                    If pGacutil.ExitCode <> 0 Then Throw New Exception("gacutil exit code " & pGacutil.ExitCode)
                 Catch ex As Exception
                     swLog.WriteLine("policy." & sPolicy & "." & sFile & " failed unGAC." & vbCrLf & ex.Message)
                     bFailed = True
@@ -463,6 +481,7 @@ Public Class Form1
         Dim sAssembly() As String = {"Act.Shared.LicProvider.dll", "Act.Shared.Utilities.dll", "Act.UI.WordProcessor.dll", "Act.Office.Addin.dll"}
 
         Dim psi As ProcessStartInfo = New ProcessStartInfo(sInstallPath & "gacutil.exe")
+        Dim pGacutil As Process
         psi.WindowStyle = ProcessWindowStyle.Hidden
 
         'GAC the assemblies
@@ -471,7 +490,9 @@ Public Class Form1
                 ' The relative file names resolve in gacutil's working directory, which is the
                 ' wrapper's current directory at this point.
                 psi.Arguments = "/silent /i " & sFile
-                Process.Start(psi)
+                pGacutil = Process.Start(psi)
+                pGacutil.WaitForExit()
+                If pGacutil.ExitCode <> 0 Then Throw New Exception("gacutil exit code " & pGacutil.ExitCode)
                 swLog.WriteLine("GACed " & sFile)
             Catch ex As Exception
                 swLog.WriteLine(sFile & " failed GAC." & vbCrLf & ex.Message)
@@ -485,7 +506,9 @@ Public Class Form1
                     ' The policy file names mirror the uninstall list, e.g.
                     ' policy.9.0.Act.Office.Addin.dll.
                     psi.Arguments = "/silent /i policy." & sPolicy & "." & sFile
-                    Process.Start(psi)
+                    pGacutil = Process.Start(psi)
+                    pGacutil.WaitForExit()
+                    If pGacutil.ExitCode <> 0 Then Throw New Exception("gacutil exit code " & pGacutil.ExitCode)
                 Catch ex As Exception
                     swLog.WriteLine("policy." & sPolicy & "." & sFile & " failed GAC." & vbCrLf & ex.Message)
                     bFailed = True
@@ -501,10 +524,15 @@ Public Class Form1
         Dim psi As ProcessStartInfo = New ProcessStartInfo("LicensingService.exe")
         psi.WindowStyle = ProcessWindowStyle.Hidden
         psi.Arguments = "/quiet /qn"
-        ' The launch is not awaited, and the catch-free call lets a launch failure propagate out
-        ' of ProcessHotFix.
-        Process.Start(psi)
-        swLog.WriteLine("Ran Licensing Service")
+        ' The launch is not awaited. A failure to launch is logged and fails the hotfix, and the
+        ' later steps still run.
+        Try
+            Process.Start(psi)
+            swLog.WriteLine("Ran Licensing Service")
+        Catch ex As Exception
+            swLog.WriteLine("LicensingService.exe failed to run." & vbCrLf & ex.Message)
+            bFailed = True
+        End Try
         swLog.WriteLine("")
         swLog.Flush()
     End Sub
@@ -550,6 +578,7 @@ Public Class Form1
         Next
 
         Try
+            If sLocaleDir = "" Then Throw New FileNotFoundException("No install subfolder holds the plugin.")
             sArguments = " /silent /codebase """ & sLocaleDir & "\Act.UI.InternetExplorer.Plugins.AttachFile.dll"""
             psi.WindowStyle = ProcessWindowStyle.Hidden
             psi.Arguments = sArguments

@@ -27,6 +27,17 @@ Public Class CheckTests
         Using host As New Host("HOST_PRODUCT=PremiumWeb")
             host.Refused("VersionTitle")
         End Using
+        Using host As New Host("HOST_PRODUCT=WebPremium")
+            host.Refused("VersionTitle")
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MissingInstallPathFails()
+        Using host As New Host()
+            Directory.Delete(host.Dir & "/registry/LocalMachine/software/act/install", True)
+            host.Refused("FailTitle")
+        End Using
     End Sub
 
     <Fact>

@@ -11,6 +11,7 @@ Public Class HotfixTests
             For Each sAssembly As String In {"Act.Shared.LicProvider", "Act.Shared.Utilities", "Act.UI.WordProcessor", "Act.Office.Addin"}
                 Assert.Contains("unGACed " & sAssembly & vbLf, log)
                 Assert.Contains("GACed " & sAssembly & ".dll" & vbLf, log)
+                Assert.True(Directory.Exists(host.Dir & "/gac/mono/gac/" & sAssembly), sAssembly)
             Next
             Assert.DoesNotContain("fail", log)
             Assert.Contains("HotFix completed", log)
@@ -27,9 +28,17 @@ Public Class HotfixTests
     <Fact>
     Public Sub MissingPayloadFileFails()
         Using host As New Host()
-            File.Delete(host.Dir & "/package/EmailShared.dll")
+            ' A file to copy, one that gacutil refuses, and the licensing service: each is logged,
+            ' and the later steps still run.
+            For Each sFile As String In {"EmailShared.dll", "Act.Shared.LicProvider.dll", "LicensingService.exe"}
+                File.Delete(host.Dir & "/package/" & sFile)
+            Next
             host.Apply("FailTitle")
-            Assert.Contains("EmailShared.dll failed to copy.", host.Log())
+            Dim log As String = host.Log()
+            Assert.Contains("EmailShared.dll failed to copy.", log)
+            Assert.Contains("Act.Shared.LicProvider.dll failed GAC.", log)
+            Assert.Contains("LicensingService.exe failed to run.", log)
+            Assert.Equal(6, host.Calls("regasm").Length)
         End Using
     End Sub
 
