@@ -220,13 +220,12 @@ Public Class Form1
         'If one of these processes is true, then ACT is running
         If sACT.Length > 0 Then
             'If the user doesn't close ACT, try again
-            Dim retVal As String
+            Dim retVal As MsgBoxResult
             Dim sMessage As String = My.Resources.ActOpen & " " & My.Resources.Cancel
             retVal = MsgBox(sMessage, MsgBoxStyle.OkCancel, My.Resources.ActTitle)
-            ' Assigning a MsgBoxResult to a String gives its number, so "2" is Cancel. After OK
-            ' the check runs again by recursion until the process is gone or the user cancels.
-            ' Each retry adds a stack frame.
-            If CDbl(retVal) = 2 Then
+            ' After OK the check runs again by recursion until the process is gone or the user
+            ' cancels. Each retry adds a stack frame.
+            If retVal = MsgBoxResult.Cancel Then
                 swLog.WriteLine("ACT! application(s) open.  User chose to cancel.")
                 swLog.Flush()
                 End
@@ -262,15 +261,15 @@ Public Class Form1
         'If one of these processes is true, then an Microsoft Office application(s) is/are running.
         'We need to check for each application so we can provide a meaningful MsgBox
         If bIsMicrosoftOpen Then
-            Dim retVal As String
+            Dim retVal As MsgBoxResult
             Dim sMessage As String = My.Resources.MSOpen & " " & My.Resources.Cancel
             retVal = MsgBox(sMessage, MsgBoxStyle.OkCancel, My.Resources.MsTitle)
-            If CDbl(retVal) = 2 Then
+            If retVal = MsgBoxResult.Cancel Then
                 swLog.WriteLine("Microsoft application(s) open.  User chose to cancel.")
                 swLog.Flush()
                 End
             Else
-                ' This re-checks by recursion, the same way CheckForOpenACT does. Only Cancel (2)
+                ' This re-checks by recursion, the same way CheckForOpenACT does. Only Cancel
                 ' ends the program.
                 CheckForOpenMicrosoft()
             End If
