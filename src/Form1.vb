@@ -117,16 +117,14 @@ Public Class Form1
     End Sub
 
     Sub CheckForAdmin()
-        Dim sAdmin As String
         Try
             Dim objUser As WindowsIdentity = WindowsIdentity.GetCurrent()
             Dim objPrincipal As New WindowsPrincipal(objUser)
 
-            ' CStr of a Boolean gives "True" or "False". If an exception is thrown here it is only
-            ' logged, bIsAdmin stays False, and the run continues.
-            sAdmin = CStr(objPrincipal.IsInRole(WindowsBuiltInRole.Administrator))
-            If sAdmin = "True" Then
-                bIsAdmin = CBool("True")
+            ' If an exception is thrown here it is only logged, bIsAdmin stays False, and the run
+            ' continues.
+            If objPrincipal.IsInRole(WindowsBuiltInRole.Administrator) Then
+                bIsAdmin = True
             Else
                 'User is not an administrator, warn out and exit.
                 Dim sMessage As String = My.Resources.NotAdmin & vbLf & My.Resources.Closing
@@ -211,11 +209,8 @@ Public Class Form1
 
     Sub CheckForOpenACT()
         'True if ACT is running
-        Dim sMajorVersion As String = Strings.Left(sFullActVersion, 3)
-        Dim sName1 As String = "ActSage"
-
         'Call these EXEs so that we can check to see if they are running
-        Dim sACT As Process() = Process.GetProcessesByName(sName1)
+        Dim sACT As Process() = Process.GetProcessesByName("ActSage")
 
         'If one of these processes is true, then ACT is running
         If sACT.Length > 0 Then
