@@ -14,7 +14,7 @@ Public Class Form1
     Public sProtexisPath As String
     Public bIsAdmin As Boolean
     Public bFailed As Boolean
-    Public sTempFolder As String
+    Public sDocumentsFolder As String
     Public sLogFile As String
     Public swLog As StreamWriter
 
@@ -180,22 +180,22 @@ Public Class Form1
 
     Private Sub ValidateProduct()
         'We can only patch ACT! Windows versions
-        Dim sTemp As String = ""
+        Dim sProductID As String = ""
         Try
             Dim rkVersionKey As RegistryKey = Registry.LocalMachine.OpenSubKey("Software\ACT\Install", True)
             Dim sKey As String
             If Not rkVersionKey Is Nothing Then
                 sKey = "ProductID"
-                sTemp = CStr(rkVersionKey.GetValue(sKey))
+                sProductID = CStr(rkVersionKey.GetValue(sKey))
                 rkVersionKey.Close()
             End If
         Catch ex As Exception
         End Try
 
-        swLog.WriteLine("ACT! product is " & sTemp)
+        swLog.WriteLine("ACT! product is " & sProductID)
 
         'This hotfix applies to ACT! for Windows only, exit if the machine does not have ACT! for Windows installed
-        If sTemp.IndexOf("Web") >= 0 Then
+        If sProductID.IndexOf("Web") >= 0 Then
             Dim sMessage As String
             sMessage = My.Resources.NotWeb & vbLf & My.Resources.Closing
             MsgBox(sMessage, MsgBoxStyle.Critical, My.Resources.VersionTitle)
@@ -585,8 +585,8 @@ Public Class Form1
     End Sub
 
     Sub CreateLogFile()
-        sTempFolder = Environment.GetFolderPath(Environment.SpecialFolder.Personal)
-        sLogFile = sTempFolder & "\Hotfix_LogFile.txt"
+        sDocumentsFolder = Environment.GetFolderPath(Environment.SpecialFolder.Personal)
+        sLogFile = sDocumentsFolder & "\Hotfix_LogFile.txt"
         ' A fresh log is written on every run, in the user's Documents folder.
         If File.Exists(sLogFile) Then
             File.Delete(sLogFile)
