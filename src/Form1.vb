@@ -75,9 +75,8 @@ Public Class Form1
         sLanguage = CultureInfo.CurrentCulture.Name
         swLog.WriteLine("Culture Info is " & sLanguage)
 
-        ' This is true for any culture other than exactly "en-US". The en-US files need no extra
-        ' copy.
-        If sLanguage.CompareTo("en-US") < 0 Or sLanguage.CompareTo("en-US") > 0 Then
+        ' The en-US files need no extra copy.
+        If sLanguage <> "en-US" Then
             If Directory.Exists(sLanguage) = True Then
                 If Directory.Exists(sInstallPath & sLanguage) = False Then
                     Directory.CreateDirectory(sInstallPath & sLanguage)
