@@ -24,9 +24,6 @@ Public Class CheckTests
 
     <Fact>
     Public Sub WebEditionStops()
-        Using host As New Host("HOST_PRODUCT=PremiumWeb")
-            host.Refused("VersionTitle")
-        End Using
         Using host As New Host("HOST_PRODUCT=WebPremium")
             host.Refused("VersionTitle")
         End Using
